@@ -121,7 +121,7 @@ static void setup(void)
     static int done;
     if (done) return;
     done = 1;
-    cardCount = MAX_CARDS;
+    cardCount = 1;
 #ifndef ETHERNET
     const char *count = getenv("USB5621A_DEV_COUNT");
     if (count) cardCount = (uint32_t)atoi(count) < MAX_CARDS ? (uint32_t)atoi(count) : MAX_CARDS;
@@ -470,8 +470,7 @@ static BOOL ai_read(void *h, double *volts, uint16_t *codes, uint32_t n, uint32_
     if (!t->init || !(volts || codes)) return 0;
     if (t->mode == 0) n = 1;                            /* One fresh sample per channel a read. */
     else {
-        *avail = (uint32_t)(task_count(t) - t->used);
-        WAIT_FOR(task_count(t) - t->used >= n, timeout);
+        WAIT_FOR((*avail = (uint32_t)(task_count(t) - t->used)) >= n, timeout);
         t->used += n;
     }
     const double *range = aiRanges[c->ai.nSampleRange];
