@@ -64,7 +64,7 @@ Friend Module USB5621AERSV
     ''' The String goes out as an ANSI string, the default for Declare. The returned handle is
     ''' closed with USB5621AE_FILE_Release.
     ''' </summary>
-    Public Declare Function USB5621AE_FILE_Create Lib "USB5621AE.dll" (ByVal strFileName As String, ByVal nOptMode As Integer) As IntPtr
+    Public Declare Function USB5621AE_FILE_Create Lib "USB5621AE.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal strFileName As String, ByVal nOptMode As Integer) As IntPtr
     Public Declare Function USB5621AE_FILE_Read Lib "USB5621AE.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
     Public Declare Function USB5621AE_FILE_Write Lib "USB5621AE.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
     Public Declare Function USB5621AE_FILE_GetLength Lib "USB5621AE.dll" (ByVal hFile As IntPtr) As ULong
@@ -72,7 +72,7 @@ Friend Module USB5621AERSV
     ''' Long is 64-bit signed. nBaseMode takes one of the BASEMODE constants above.
     ''' </summary>
     Public Declare Function USB5621AE_FILE_SetOffset Lib "USB5621AE.dll" (ByVal hFile As IntPtr, ByVal nOffsetBytes As Long, ByVal nBaseMode As Integer) As Boolean
-    Public Declare Function USB5621AE_FILE_GetDiskFreeBytes Lib "USB5621AE.dll" (ByVal strDiskName As String) As ULong
+    Public Declare Function USB5621AE_FILE_GetDiskFreeBytes Lib "USB5621AE.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal strDiskName As String) As ULong
     Public Declare Function USB5621AE_FILE_Release Lib "USB5621AE.dll" (ByVal hFile As IntPtr) As Boolean
     Public Declare Function USB5621AE_AUX_kbhit Lib "USB5621AE.dll" () As Boolean
     ''' <summary>
@@ -88,7 +88,7 @@ Friend Module USB5621AERSV
     ''' nUnitType takes one of the UNIT_TYPE constants. pRetUnitType is written back into the
     ''' caller's variable.
     ''' </summary>
-    Public Declare Function USB5621AE_AUX_GetCPUTime Lib "USB5621AE.dll" (ByVal nUnitType As Integer, ByRef pRetUnitType As Integer, ByVal strUnitType As String) As Double
+    Public Declare Function USB5621AE_AUX_GetCPUTime Lib "USB5621AE.dll" (ByVal nUnitType As Integer, ByRef pRetUnitType As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal strUnitType As String) As Double
 
 End Module
 End Namespace
