@@ -395,34 +395,16 @@ static int ai_valid(const ai_param_t *p)
         && !p->nReserved2[0] && !p->nReserved2[1] && !p->nReserved2[2] && !p->nReserved2[3] && !p->nReserved2[4];
 }
 
-BOOL F(AI_VerifyParam)(void *h, ai_param_t *p)
-{
-    CARD(h);
-    return p && ai_valid(p);
-}
+/* VerifyParam, ResetParam, SaveParam and LoadParam of the AI or AO task; the saved parameters stay
+   in the card across Release and Create. */
+#define PARAM_CALLS(KIND, kind) \
+    BOOL F(KIND##_VerifyParam)(void *h, kind##_param_t *p) { CARD(h); return p && kind##_valid(p); } \
+    BOOL F(KIND##_ResetParam)(void *h, kind##_param_t *p) { CARD(h); kind##_defaults(p); return 1; } \
+    BOOL F(KIND##_SaveParam)(void *h, kind##_param_t *p) { CARD(h); c->kind##Saved = *p; c->kind##HasSaved = 1; return 1; } \
+    BOOL F(KIND##_LoadParam)(void *h, kind##_param_t *p) \
+    { CARD(h); if (c->kind##HasSaved) *p = c->kind##Saved; else kind##_defaults(p); return 1; }
 
-BOOL F(AI_ResetParam)(void *h, ai_param_t *p)
-{
-    CARD(h);
-    ai_defaults(p);
-    return 1;
-}
-
-BOOL F(AI_SaveParam)(void *h, ai_param_t *p)
-{
-    CARD(h);
-    c->aiSaved = *p;
-    c->aiHasSaved = 1;
-    return 1;
-}
-
-BOOL F(AI_LoadParam)(void *h, ai_param_t *p)
-{
-    CARD(h);
-    if (c->aiHasSaved) *p = c->aiSaved;
-    else ai_defaults(p);
-    return 1;
-}
+PARAM_CALLS(AI, ai)
 
 BOOL F(AI_InitTask)(void *h, ai_param_t *p, void *event)
 {
@@ -578,34 +560,7 @@ static int ao_valid(const ao_param_t *p)
         && !p->nReserved1[0] && !p->nReserved1[1] && !p->nReserved1[2] && !p->nReserved1[3] && !p->nReserved1[4];
 }
 
-BOOL F(AO_VerifyParam)(void *h, ao_param_t *p)
-{
-    CARD(h);
-    return p && ao_valid(p);
-}
-
-BOOL F(AO_ResetParam)(void *h, ao_param_t *p)
-{
-    CARD(h);
-    ao_defaults(p);
-    return 1;
-}
-
-BOOL F(AO_SaveParam)(void *h, ao_param_t *p)
-{
-    CARD(h);
-    c->aoSaved = *p;
-    c->aoHasSaved = 1;
-    return 1;
-}
-
-BOOL F(AO_LoadParam)(void *h, ao_param_t *p)
-{
-    CARD(h);
-    if (c->aoHasSaved) *p = c->aoSaved;
-    else ao_defaults(p);
-    return 1;
-}
+PARAM_CALLS(AO, ao)
 
 /* What a channel outputs now: in timed modes the written sample due at this time. */
 static uint16_t ao_now(card_t *c, int channel)
