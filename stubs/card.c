@@ -612,11 +612,17 @@ BOOL F(AO_ReleaseTask)(void *h)
     return task_release(&c->aoTask);
 }
 
+/* Samples per channel written and not yet played. */
+static uint32_t ao_queued(card_t *c)
+{
+    uint64_t played = task_count(&c->aoTask);
+    return c->aoWritten > played ? (uint32_t)(c->aoWritten - played) : 0;
+}
+
 BOOL F(AO_GetStatus)(void *h, status_t *s)
 {
     CARD(h);
-    uint64_t played = task_count(&c->aoTask);
-    fill_status(&c->aoTask, s, c->aoWritten > played ? c->aoWritten - played : 0);
+    fill_status(&c->aoTask, s, ao_queued(c));
     return 1;
 }
 
@@ -636,7 +642,7 @@ static BOOL ao_write(void *h, uint16_t *codes, uint32_t n, uint32_t *written, ui
         c->aoWritten += n;
     }
     *written = n;
-    *avail = (uint32_t)(c->aoWritten - (c->aoWritten < task_count(&c->aoTask) ? c->aoWritten : task_count(&c->aoTask)));
+    *avail = ao_queued(c);
     return 1;
 }
 
