@@ -65,8 +65,8 @@ Friend Module USB5621AERSV
     ''' closed with USB5621AE_FILE_Release.
     ''' </summary>
     Public Declare Function USB5621AE_FILE_Create Lib "USB5621AE.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal strFileName As String, ByVal nOptMode As Integer) As IntPtr
-    Public Declare Function USB5621AE_FILE_Read Lib "USB5621AE.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
-    Public Declare Function USB5621AE_FILE_Write Lib "USB5621AE.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
+    Public Declare Function USB5621AE_FILE_Read Lib "USB5621AE.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
+    Public Declare Function USB5621AE_FILE_Write Lib "USB5621AE.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
     Public Declare Function USB5621AE_FILE_GetLength Lib "USB5621AE.dll" (ByVal hFile As IntPtr) As ULong
     ''' <summary>
     ''' Long is 64-bit signed. nBaseMode takes one of the BASEMODE constants above.

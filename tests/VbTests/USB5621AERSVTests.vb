@@ -55,19 +55,33 @@ Public Class USB5621AERSVTests
     End Sub
 
     <Fact>
-    Public Sub J22_FilesWriteAndReadThroughTheBufferArgument()
+    Public Sub J22_FilesWriteAndReadTheCallersBuffer()
         Dim strFileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())
-        Dim pData As New IntPtr(&H1122334455667788L), pBack As IntPtr
-        Assert.Equal(New IntPtr(-1), USB5621AE_FILE_Create(strFileName, USB5621AE_FILE_OPTMODE_OPEN_EXISTING))
-        Dim hFile As IntPtr = USB5621AE_FILE_Create(strFileName, USB5621AE_FILE_OPTMODE_OPEN_ALWAYS)
-        Assert.Equal(8UI, USB5621AE_FILE_Write(hFile, pData, 8))
-        Assert.Equal(8UL, USB5621AE_FILE_GetLength(hFile))
-        Assert.True(USB5621AE_FILE_SetOffset(hFile, 0, USB5621AE_FILE_BASEMODE_BEGIN))
-        Assert.Equal(8UI, USB5621AE_FILE_Read(hFile, pBack, 8))
-        Assert.Equal(pData, pBack)
-        Assert.True(USB5621AE_FILE_Release(hFile))
+        Dim nData(19) As Byte, nBack(19) As Byte, nExpected(19) As Byte
+        For i As Integer = 0 To 19
+            nData(i) = CByte(i + 1)
+            nExpected(i) = If(i < 12, CByte(i + 6), CByte(&HFF))
+        Next
+        Dim pData As IntPtr = Marshal.AllocHGlobal(20), pBack As IntPtr = Marshal.AllocHGlobal(20)
+        Try
+            Marshal.Copy(nData, 0, pData, 20)
+            Marshal.Copy(Enumerable.Repeat(CByte(&HFF), 20).ToArray(), 0, pBack, 20)
+            Assert.Equal(New IntPtr(-1), USB5621AE_FILE_Create(strFileName, USB5621AE_FILE_OPTMODE_OPEN_EXISTING))
+            Dim hFile As IntPtr = USB5621AE_FILE_Create(strFileName, USB5621AE_FILE_OPTMODE_OPEN_ALWAYS)
+            Assert.Equal(20UI, USB5621AE_FILE_Write(hFile, pData, 20))
+            Assert.Equal(20UL, USB5621AE_FILE_GetLength(hFile))
+            Assert.True(USB5621AE_FILE_SetOffset(hFile, 5, USB5621AE_FILE_BASEMODE_BEGIN))
+            Assert.Equal(12UI, USB5621AE_FILE_Read(hFile, pBack, 12))
+            Assert.True(USB5621AE_FILE_Release(hFile))
+            Marshal.Copy(pBack, nBack, 0, 20)
+            Assert.Equal(nExpected, nBack)
+            Assert.Equal(nData, IO.File.ReadAllBytes(strFileName))
+        Finally
+            Marshal.FreeHGlobal(pData)
+            Marshal.FreeHGlobal(pBack)
+            IO.File.Delete(strFileName)
+        End Try
         Assert.True(USB5621AE_FILE_GetDiskFreeBytes(IO.Path.GetTempPath()) > 0UL)
-        IO.File.Delete(strFileName)
     End Sub
 
     <Fact>
