@@ -22,7 +22,7 @@ void stub_sleep(double seconds)
 {
     if (seconds <= 0) return;
     struct timespec t = { (time_t)seconds, (long)((seconds - (time_t)seconds) * 1e9) };
-    nanosleep(&t, NULL);
+    while (nanosleep(&t, &t) == -1 && errno == EINTR) ;   /* a signal leaves the rest in t */
 }
 
 void *CreateEvent(const char *attributes, BOOL manualReset, BOOL initialState, const char *name)

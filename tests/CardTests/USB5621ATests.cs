@@ -363,6 +363,14 @@ namespace Sys.Tests
             Assert.True(USB5621A_AUX_DelayTime(30000));
             double fEnd = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, ref strUnit);
             Assert.InRange(fEnd - fStart, 30, 1000);
+            using (var child = System.Diagnostics.Process.Start("sleep", "0.05"))
+            {
+                fStart = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, ref strUnit);
+                Assert.True(USB5621A_AUX_DelayTime(300000));
+                Assert.True(child.HasExited);
+            }
+            fEnd = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, ref strUnit);
+            Assert.True(fEnd - fStart >= 300, "the delay goes on through a signal");
             Assert.Equal((USB5621A_UNIT_TYPE_MS, (sbyte)'m'), (nRetUnit, strUnit));
             double fAuto = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_AUTO, ref nRetUnit, ref strUnit);
             Assert.InRange(nRetUnit, USB5621A_UNIT_TYPE_S, USB5621A_UNIT_TYPE_D);
