@@ -719,11 +719,10 @@ namespace Sys
         public static extern bool USB5621A_AO_WaitUntilTaskDone(IntPtr hDevice, double fTimeout);
 
         /// <summary>
-        /// The buffer is declared as UInt16 even though the name says analog; its element type
-        /// decides how the native side reads each value.
+        /// The buffer holds volts as doubles, interleaved by enabled channel.
         /// </summary>
         [DllImport("USB5621A_64.DLL", EntryPoint = "USB5621A_AO_WriteAnalog")]
-        public static extern bool USB5621A_AO_WriteAnalog(IntPtr hDevice, UInt16[] fAnlgArray, uint nWriteSampsPerChan,
+        public static extern bool USB5621A_AO_WriteAnalog(IntPtr hDevice, double[] fAnlgArray, uint nWriteSampsPerChan,
             ref uint pSampsPerChanWritten, ref uint pAvailSampsPerChan, double fTimeout);
 
         [DllImport("USB5621A_64.DLL", EntryPoint = "USB5621A_AO_WriteBinary")]

@@ -93,7 +93,7 @@ namespace Sys
         [DllImport("USB5621AE_64.DLL", CallingConvention = CallingConvention.StdCall)]
         public static extern IntPtr USB5621AE_DEV_CreateA(String strIPAddr, int nSendTimeout, int nRecvTimeout);
         [DllImport("USB5621AE_64.DLL", CallingConvention = CallingConvention.StdCall)]
-        public static extern IntPtr USB5621AE_DEV_CreateW(String strIPAddr, int nSendTimeout, int nRecvTimeout);
+        public static extern IntPtr USB5621AE_DEV_CreateW([MarshalAs(UnmanagedType.LPWStr)] String strIPAddr, int nSendTimeout, int nRecvTimeout);
 
         [DllImport("USB5621AE_64.DLL", CallingConvention = CallingConvention.StdCall)]
         public static extern bool USB5621AE_GetNetCfgA(IntPtr hDevice, ref DEVICE_NET_INFO_A pNetInfo);
@@ -160,7 +160,7 @@ namespace Sys
         [DllImport("USB5621AE_64.DLL", CallingConvention = CallingConvention.StdCall)]
         public static extern bool USB5621AE_AO_WaitUntilTaskDone(IntPtr hDevice, double fTimeout);
         [DllImport("USB5621AE_64.DLL", CallingConvention = CallingConvention.StdCall)]
-        public static extern bool USB5621AE_AO_WriteAnalog(IntPtr hDevice, ushort[] nBinArray, uint nWriteSampsPerChan, ref uint pSampsPerChanWritten, ref uint pAvailSampsPerChan, double fTimeout);
+        public static extern bool USB5621AE_AO_WriteAnalog(IntPtr hDevice, double[] fAnlgArray, uint nWriteSampsPerChan, ref uint pSampsPerChanWritten, ref uint pAvailSampsPerChan, double fTimeout);
         [DllImport("USB5621AE_64.DLL", CallingConvention = CallingConvention.StdCall)]
         public static extern bool USB5621AE_AO_WriteBinary(IntPtr hDevice, ushort[] nBinArray, uint nWriteSampsPerChan, ref uint pSampsPerChanWritten, ref uint pAvailSampsPerChan, double fTimeout);
         [DllImport("USB5621AE_64.DLL", CallingConvention = CallingConvention.StdCall)]
@@ -237,21 +237,21 @@ namespace Sys
         }
 
         /// <summary>
-        /// This struct has no StructLayout attribute, but C# structs default to sequential layout,
-        /// so it lays out the same way as the A form.
+        /// The A form's fields, each character a 2-byte UTF-16 unit as the W calls take it.
         /// </summary>
+        [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
         public struct DEVICE_NET_INFO_W
         {
-            public sbyte strIP0, strIP1, strIP2, strIP3, strIP4, strIP5, strIP6,
+            public char strIP0, strIP1, strIP2, strIP3, strIP4, strIP5, strIP6,
                 strIP7, strIP8, strIP9, strIP10, strIP11, strIP12, strIP13, strIP14, strIP15;
-            public sbyte strSubnetMask0, strSubnetMask1, strSubnetMask2, strSubnetMask3, strSubnetMask4,
+            public char strSubnetMask0, strSubnetMask1, strSubnetMask2, strSubnetMask3, strSubnetMask4,
                  strSubnetMask5, strSubnetMask6, strSubnetMask7, strSubnetMask8, strSubnetMask9,
                 strSubnetMask10, strSubnetMask11, strSubnetMask12, strSubnetMask13, strSubnetMask14,
                 strSubnetMask15;
-            public sbyte strGateway0, strGateway1, strGateway2, strGateway3, strGateway4, strGateway5, strGateway6,
+            public char strGateway0, strGateway1, strGateway2, strGateway3, strGateway4, strGateway5, strGateway6,
                      strGateway7, strGateway8, strGateway9, strGateway10, strGateway11, strGateway12,
                 strGateway13, strGateway14, strGateway15;
-            public sbyte strMAC0, strMAC1, strMAC2, strMAC3, strMAC4, strMAC5, strMAC6, strMAC7, strMAC8, strMAC9, strMAC10, strMAC11,
+            public char strMAC0, strMAC1, strMAC2, strMAC3, strMAC4, strMAC5, strMAC6, strMAC7, strMAC8, strMAC9, strMAC10, strMAC11,
                 strMAC12, strMAC13, strMAC14, strMAC15, strMAC16, strMAC17, strMAC18, strMAC19, strMAC20;
         }
         // Analog input Structure

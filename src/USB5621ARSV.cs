@@ -147,11 +147,10 @@ namespace Sys
         public static extern bool USB5621A_AUX_DelayTime(UInt32 nMicrosecond);
 
         /// <summary>
-        /// The unit name is written through a single SByte reference, so only its first character
-        /// reaches managed code.
+        /// The driver writes the unit name into the strUnitType buffer, sized by the caller.
         /// </summary>
         [DllImport("USB5621A_64.DLL")]
-        public static extern double USB5621A_USB5621A_AUX_GetCPUTime(int nUnitType, ref int pRetUnitType, ref SByte strUnitType);
+        public static extern double USB5621A_USB5621A_AUX_GetCPUTime(int nUnitType, ref int pRetUnitType, SByte[] strUnitType);
     }
 
 }

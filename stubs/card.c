@@ -302,7 +302,13 @@ static void *create(const char *ip)
 }
 
 void *USB5621AE_DEV_CreateA(const char *ip, int sendTimeout, int recvTimeout) { return create(ip); }
-void *USB5621AE_DEV_CreateW(const char *ip, int sendTimeout, int recvTimeout) { return create(ip); }
+/* The W calls take their text in UTF-16 units; the address and MAC text is ASCII. */
+void *USB5621AE_DEV_CreateW(const uint16_t *ip, int sendTimeout, int recvTimeout)
+{
+    char a[64] = "";
+    for (size_t i = 0; ip && i < sizeof a - 1 && ip[i]; i++) a[i] = (char)ip[i];
+    return create(ip ? a : NULL);
+}
 
 static BOOL net_cfg(void *h, net_info_t *to, const net_info_t *from)
 {
@@ -314,9 +320,24 @@ static BOOL net_cfg(void *h, net_info_t *to, const net_info_t *from)
 }
 
 BOOL USB5621AE_GetNetCfgA(void *h, net_info_t *p) { return net_cfg(h, p, &net); }
-BOOL USB5621AE_GetNetCfgW(void *h, net_info_t *p) { return net_cfg(h, p, &net); }
 BOOL USB5621AE_SetNetCfgA(void *h, net_info_t *p) { return net_cfg(h, &net, p); }
-BOOL USB5621AE_SetNetCfgW(void *h, net_info_t *p) { return net_cfg(h, &net, p); }
+
+/* DEVICE_NET_INFO_W: net_info_t's fields, a UTF-16 unit a character. */
+BOOL USB5621AE_GetNetCfgW(void *h, uint16_t *p)
+{
+    net_info_t a;
+    if (!p || !net_cfg(h, &a, &net)) return 0;
+    for (size_t i = 0; i < sizeof a; i++) p[i] = (unsigned char)((char *)&a)[i];
+    return 1;
+}
+
+BOOL USB5621AE_SetNetCfgW(void *h, uint16_t *p)
+{
+    net_info_t a;
+    if (!p) return 0;
+    for (size_t i = 0; i < sizeof a; i++) ((char *)&a)[i] = (char)p[i];
+    return net_cfg(h, &net, &a);
+}
 #else
 void *USB5621A_DEV_Create(uint32_t index, BOOL usePhysIdx)
 {
@@ -646,9 +667,19 @@ static BOOL ao_write(void *h, uint16_t *codes, uint32_t n, uint32_t *written, ui
     return 1;
 }
 
-BOOL F(AO_WriteAnalog)(void *h, uint16_t *codes, uint32_t n, uint32_t *written, uint32_t *avail, double timeout)
+/* Volts interleaved by enabled channel, each turned into the code of its channel's range. */
+BOOL F(AO_WriteAnalog)(void *h, double *volts, uint32_t n, uint32_t *written, uint32_t *avail, double timeout)
 {
-    return ao_write(h, codes, n, written, avail, timeout);
+    CARD(h);
+    uint32_t count = volts ? n * c->aoEnCount : 0;
+    uint16_t *codes = malloc(count * sizeof *codes + 1);
+    for (uint32_t i = 0; codes && i < count; i++) {
+        const double *range = aoRanges[c->aoRange[i % c->aoEnCount + !c->aoEn[0]]];
+        codes[i] = volt_to_code(volts[i], range[1], width(range));
+    }
+    BOOL ok = volts && codes && ao_write(h, codes, n, written, avail, timeout);
+    free(codes);
+    return ok;
 }
 
 BOOL F(AO_WriteBinary)(void *h, uint16_t *codes, uint32_t n, uint32_t *written, uint32_t *avail, double timeout)

@@ -41,10 +41,13 @@ namespace Sys.Tests
             Assert.Equal((IntPtr)(-1), USB5621AE_DEV_CreateA("127.0.0.1", 1000, 1000));
             IntPtr hMoved = USB5621AE_DEV_CreateW("127.0.0.2", 1000, 1000);
             var infoW = new DEVICE_NET_INFO_W();
+            var chars = MemoryMarshal.CreateSpan(ref infoW.strIP0, 69);
             Assert.True(USB5621AE_GetNetCfgW(hMoved, ref infoW));
-            Assert.Equal("127.0.0.2", Text(MemoryMarshal.AsBytes(MemoryMarshal.CreateSpan(ref infoW, 1)).Slice(0, 16)));
-            Encoding.ASCII.GetBytes("127.0.0.1\0").CopyTo(bytes);
-            Assert.True(USB5621AE_SetNetCfgW(hMoved, ref infoW) && USB5621AE_SetNetCfgA(hMoved, ref info));
+            Assert.Equal("127.0.0.2", new string(chars.Slice(0, 16)).TrimEnd('\0'));
+            Assert.Equal(Text(bytes.Slice(48, 21)), new string(chars.Slice(48, 21)).TrimEnd('\0'));
+            "127.0.0.1\0".CopyTo(chars);
+            Assert.True(USB5621AE_SetNetCfgW(hMoved, ref infoW) && USB5621AE_GetNetCfgA(hMoved, ref info));
+            Assert.Equal("127.0.0.1", Text(bytes.Slice(0, 16)));
         }
 
         [Fact]
@@ -105,8 +108,8 @@ namespace Sys.Tests
             Assert.True(USB5621AE_AO_LoadParam(hDevice, ref loaded));
             Assert.Equal(100.0, loaded.fSampleRate);
             Assert.True(USB5621AE_AO_InitTask(hDevice, ref loaded, IntPtr.Zero));
-            Assert.True(USB5621AE_AO_WriteAnalog(hDevice, new ushort[] { 0x1000, 0x2000 }, 2, ref nDone, ref nAvail, 1.0));
-            Assert.True(USB5621AE_AO_WriteBinary(hDevice, new ushort[] { 0x4000 }, 1, ref nDone, ref nAvail, 1.0));
+            Assert.True(USB5621AE_AO_WriteBinary(hDevice, new ushort[] { 0x1000 }, 1, ref nDone, ref nAvail, 1.0));
+            Assert.True(USB5621AE_AO_WriteAnalog(hDevice, new[] { 1.25, 2.5 }, 2, ref nDone, ref nAvail, 1.0));
             Assert.True(USB5621AE_AO_StartTask(hDevice) && USB5621AE_AO_SendSoftTrig(hDevice));
             Assert.True(USB5621AE_AO_WaitUntilTaskDone(hDevice, 1.0));
             var status = new USB5621AE_AO_STATUS();

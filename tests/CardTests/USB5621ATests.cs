@@ -197,7 +197,7 @@ namespace Sys.Tests
             var fAnlgArray = new double[2];
             var nBinArray = new ushort[2];
             Assert.True(USB5621A_AO_InitTask(hDevice, ref param, IntPtr.Zero));
-            Assert.True(USB5621A_AO_WriteAnalog(hDevice, new ushort[] { 0xC000, 0x8000 }, 1, ref nRead, ref nAvail, 1.0));
+            Assert.True(USB5621A_AO_WriteAnalog(hDevice, new[] { 5.0, 2.5 }, 1, ref nRead, ref nAvail, 1.0));
             Assert.True(USB5621A_AO_ReadbackAnalog(hDevice, fAnlgArray));
             Assert.Equal((5.0, 2.5), (fAnlgArray[0], fAnlgArray[1]));
             Assert.True(USB5621A_AO_ReleaseTask(hDevice));
@@ -358,21 +358,21 @@ namespace Sys.Tests
         public void J14_DelayAndCpuTimeAgree()
         {
             int nRetUnit = -1;
-            sbyte strUnit = 0;
-            double fStart = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, ref strUnit);
+            var strUnit = new sbyte[8];
+            double fStart = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, strUnit);
             Assert.True(USB5621A_AUX_DelayTime(30000));
-            double fEnd = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, ref strUnit);
+            double fEnd = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, strUnit);
             Assert.InRange(fEnd - fStart, 30, 1000);
             using (var child = System.Diagnostics.Process.Start("sleep", "0.05"))
             {
-                fStart = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, ref strUnit);
+                fStart = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, strUnit);
                 Assert.True(USB5621A_AUX_DelayTime(300000));
                 Assert.True(child.HasExited);
             }
-            fEnd = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, ref strUnit);
+            fEnd = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_MS, ref nRetUnit, strUnit);
             Assert.True(fEnd - fStart >= 300, "the delay goes on through a signal");
-            Assert.Equal((USB5621A_UNIT_TYPE_MS, (sbyte)'m'), (nRetUnit, strUnit));
-            double fAuto = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_AUTO, ref nRetUnit, ref strUnit);
+            Assert.Equal((USB5621A_UNIT_TYPE_MS, (sbyte)'m'), (nRetUnit, strUnit[0]));
+            double fAuto = USB5621A_USB5621A_AUX_GetCPUTime(USB5621A_UNIT_TYPE_AUTO, ref nRetUnit, strUnit);
             Assert.InRange(nRetUnit, USB5621A_UNIT_TYPE_S, USB5621A_UNIT_TYPE_D);
             Assert.True(fAuto >= 1);
         }
