@@ -8,7 +8,7 @@ using Xunit;
 
 namespace Sys.Tests
 {
-    /// <summary>J1: the demo started as a user starts it, on the stand-in card.</summary>
+    /// <summary>The demo started as a user starts it, on the stand-in card.</summary>
     public class ProgramTests
     {
         static Process Start(string name, string value)

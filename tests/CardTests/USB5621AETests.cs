@@ -7,7 +7,7 @@ using static Sys.USB5621AE;
 
 namespace Sys.Tests
 {
-    /// <summary>J15 to J19: the Ethernet card's C# declarations, called as a caller's code calls them.</summary>
+    /// <summary>The Ethernet card's C# declarations, called as a caller's code calls them.</summary>
     public class USB5621AETests : IDisposable
     {
         [DllImport("libc")] static extern int setenv(string name, string value, int overwrite);
@@ -26,7 +26,7 @@ namespace Sys.Tests
         static string Text(Span<byte> bytes) => Encoding.ASCII.GetString(bytes.Slice(0, bytes.IndexOf((byte)0)));
 
         [Fact]
-        public void J15_CardOpensAtItsNetAddressOnly()
+        public void CardOpensAtItsNetAddressOnly()
         {
             var info = new DEVICE_NET_INFO_A();
             var bytes = MemoryMarshal.AsBytes(MemoryMarshal.CreateSpan(ref info, 1));
@@ -51,7 +51,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J16_FiniteAcquisitionScalesWithAndWithoutGain()
+        public void FiniteAcquisitionScalesWithAndWithoutGain()
         {
             var param = new USB5621AE_AI_PARAM();
             Assert.True(USB5621AE_AI_ResetParam(hDevice, ref param));
@@ -95,7 +95,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J17_TimedOutputPlaysAtItsDoubleRate()
+        public void TimedOutputPlaysAtItsDoubleRate()
         {
             var param = new USB5621AE_AO_PARAM();
             Assert.True(USB5621AE_AO_ResetParam(hDevice, ref param));
@@ -135,7 +135,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J18_CounterCountsDownWhileStarted()
+        public void CounterCountsDownWhileStarted()
         {
             var param = new USB5621AE_CTR_PARAM { nInitValue = 500000 };
             uint nCount = 0;
@@ -148,7 +148,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J19_LinesFollowTheirPort()
+        public void LinesFollowTheirPort()
         {
             uint nPortData = 0, nLineData = 0;
             var bLines = new uint[] { 0, 1, 0, 0, 0, 0, 0, 1 };

@@ -7,7 +7,7 @@ using static Sys.USB5621ARSV;
 
 namespace Sys.Tests
 {
-    /// <summary>J2 to J14: the USB card's declarations, called as a caller's code calls them.</summary>
+    /// <summary>The USB card's declarations, called as a caller's code calls them.</summary>
     public class USB5621ATests : IDisposable
     {
         [DllImport("libc")] static extern int setenv(string name, string value, int overwrite);
@@ -49,7 +49,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J2_DeviceIsOpenedByIndexAndReleased()
+        public void DeviceIsOpenedByIndexAndReleased()
         {
             uint nLgcIdx = 9, nPhysIdx = 9, nSpeed = 0;
             Assert.Equal(1u, USB5621A_DEV_GetCount());
@@ -62,7 +62,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J3_FiniteTaskAcquiresItsSamplesAndSetsTheEvent()
+        public void FiniteTaskAcquiresItsSamplesAndSetsTheEvent()
         {
             var param = AIParam(USB5621A_AI_SAMPMODE_FINITE, 50, 1000);
             IntPtr hEvent = Program.CreateEvent(null, false, false, null);
@@ -78,15 +78,15 @@ namespace Sys.Tests
             var status = new USB5621A_AI_STATUS();
             Assert.True(USB5621A_AI_GetStatus(hDevice, ref status));
             Assert.Equal((1u, 50L), (status.bTaskDone, status.nSampsPerChanAcquired));
+            uint nStarts = status.nStartTaskCnt, nReleases = status.nReleaseTaskCnt; // kept by the card
             Assert.True(USB5621A_AI_StopTask(hDevice));
             Assert.True(USB5621A_AI_ReleaseTask(hDevice));
             Assert.True(USB5621A_AI_GetStatus(hDevice, ref status));
-            Assert.Equal(1u, status.nStartTaskCnt);
-            Assert.Equal(1u, status.nReleaseTaskCnt);
+            Assert.Equal((nStarts, nReleases + 1), (status.nStartTaskCnt, status.nReleaseTaskCnt));
         }
 
         [Fact]
-        public void J3_ContinuousTaskWaitsForTheSoftTriggerAndReadsOnWithoutEnd()
+        public void ContinuousTaskWaitsForTheSoftTriggerAndReadsOnWithoutEnd()
         {
             var param = AIParam(USB5621A_AI_SAMPMODE_CONTINUOUS, 20, 1000);
             param.bDTriggerEn = 1;
@@ -103,7 +103,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J3_OneDemandReadGivesOneSampleAndFiniteReadBeyondItsEndTimesOut()
+        public void OneDemandReadGivesOneSampleAndFiniteReadBeyondItsEndTimesOut()
         {
             var param = AIParam(USB5621A_AI_SAMPMODE_ONE_DEMAND, 1, 1000);
             var fAnlgArray = new double[40];
@@ -122,7 +122,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J4_ScalingAgreesWithTheReadsThroughGainAndRange()
+        public void ScalingAgreesWithTheReadsThroughGainAndRange()
         {
             var param = AIParam(USB5621A_AI_SAMPMODE_ONE_DEMAND, 1, 1000);
             param.nSampleRange = USB5621A_AI_SAMPRANGE_N5_P5V;
@@ -160,7 +160,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J5_SavedParametersOutliveTheHandle()
+        public void SavedParametersOutliveTheHandle()
         {
             var param = AIParam(USB5621A_AI_SAMPMODE_FINITE, 10, 500);
             Assert.True(USB5621A_AI_VerifyParam(hDevice, ref param));
@@ -181,7 +181,7 @@ namespace Sys.Tests
         [InlineData("fSampleRate", 1e9)]
         [InlineData("nReserved0", 1u)]
         [InlineData("nReserved6", 1u)]
-        public void J5_VerifyRefusesOutOfRangeAndReservedFields(string field, object value)
+        public void VerifyRefusesOutOfRangeAndReservedFields(string field, object value)
         {
             object param = AIParam(USB5621A_AI_SAMPMODE_CONTINUOUS, 10, 1000);
             typeof(USB5621A_AI_PARAM).GetField(field).SetValue(param, value);
@@ -191,7 +191,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J6_OneDemandWritesAtOnceAndFiniteTaskPlaysItsSamples()
+        public void OneDemandWritesAtOnceAndFiniteTaskPlaysItsSamples()
         {
             var param = AOParam(USB5621A_AO_SAMPMODE_ONE_DEMAND);
             var fAnlgArray = new double[2];
@@ -220,7 +220,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J7_OutputRangesScaleBothWays()
+        public void OutputRangesScaleBothWays()
         {
             var info = new USB5621A_AO_MAIN_INFO();
             var range = new USB5621A_AO_VOLT_RANGE_INFO();
@@ -242,7 +242,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J8_OutputParametersResetSaveLoadAndVerify()
+        public void OutputParametersResetSaveLoadAndVerify()
         {
             var param = AOParam(USB5621A_AO_SAMPMODE_CONTINUOUS);
             var loaded = new USB5621A_AO_PARAM();
@@ -258,7 +258,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J9_CounterCountsDownWhileStartedAndHoldsAfterStop()
+        public void CounterCountsDownWhileStartedAndHoldsAfterStop()
         {
             var param = new USB5621A_CTR_PARAM { nInitValue = 1000000 };
             uint nCount = 0, nHeld = 0;
@@ -278,7 +278,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J10_PortsReadBackWhatIsWrittenLineByLine()
+        public void PortsReadBackWhatIsWrittenLineByLine()
         {
             uint nPortData = 0, nLineData = 0;
             var bLines = new uint[8];
@@ -296,7 +296,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J11_CalibrationDataIsKeptPerChannel()
+        public void CalibrationDataIsKeptPerChannel()
         {
             byte[] nOffset = { 1, 2, 3, 4, 5, 6 }, nGain = { 9, 8, 7, 6, 5, 4 };
             byte[] nOffsetRead = new byte[6], nGainRead = new byte[6];
@@ -311,7 +311,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J12_PhysicalIndexOpensTheCardAndAttributesAreKept()
+        public void PhysicalIndexOpensTheCardAndAttributesAreKept()
         {
             uint nPhysIdx = 0, nPID = 0, nDll = 0, nDriver = 0, nFirmware = 0, nSerial = 0;
             Assert.True(USB5621A_DEV_SetPhysIdx(hDevice, 7));
@@ -328,7 +328,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J13_DriverFilesAreRealFiles()
+        public void DriverFilesAreRealFiles()
         {
             string strFileName = System.IO.Path.GetTempFileName();
             IntPtr pBuffer = Marshal.AllocHGlobal(4);
@@ -355,7 +355,7 @@ namespace Sys.Tests
         }
 
         [Fact]
-        public void J14_DelayAndCpuTimeAgree()
+        public void DelayAndCpuTimeAgree()
         {
             int nRetUnit = -1;
             var strUnit = new sbyte[8];

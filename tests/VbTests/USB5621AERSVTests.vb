@@ -5,7 +5,7 @@ Imports Sys.USB5621AERSV
 
 Namespace Sys.Tests
 ''' <summary>
-''' J20 to J23: the Visual Basic module's calls on a card created through the C# declarations.
+''' The Visual Basic module's calls on a card created through the C# declarations.
 ''' </summary>
 Public Class USB5621AERSVTests
     Implements IDisposable
@@ -17,7 +17,7 @@ Public Class USB5621AERSVTests
     End Sub
 
     <Fact>
-    Public Sub J20_SelfCalRunsOnlyOnAnIdleCardAndCalDataIsKept()
+    Public Sub SelfCalRunsOnlyOnAnIdleCardAndCalDataIsKept()
         Dim param As New USB5621AE_AI_PARAM()
         Assert.True(USB5621AE_AI_ResetParam(hDevice, param))
         Assert.True(USB5621AE_AI_InitTask(hDevice, param, IntPtr.Zero))
@@ -41,7 +41,7 @@ Public Class USB5621AERSVTests
     End Sub
 
     <Fact>
-    Public Sub J21_AttributesAreKeptByTheCard()
+    Public Sub AttributesAreKeptByTheCard()
         Dim nValue As UInteger, nDll As UInteger, nDriver As UInteger, nFirmware As UInteger
         Assert.True(USB5621AE_DEV_SetPhysIdx(hDevice, 3))
         Assert.True(USB5621AE_DEV_GetPhysIdx(hDevice, nValue))
@@ -55,7 +55,7 @@ Public Class USB5621AERSVTests
     End Sub
 
     <Fact>
-    Public Sub J22_FilesWriteAndReadTheCallersBuffer()
+    Public Sub FilesWriteAndReadTheCallersBuffer()
         Dim strFileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())
         Dim nData(19) As Byte, nBack(19) As Byte, nExpected(19) As Byte
         For i As Integer = 0 To 19
@@ -85,7 +85,7 @@ Public Class USB5621AERSVTests
     End Sub
 
     <Fact>
-    Public Sub J23_DelayAndCpuTimeAgree()
+    Public Sub DelayAndCpuTimeAgree()
         Dim nRetUnit As Integer = -1
         Dim fStart As Double = USB5621AE_AUX_GetCPUTime(USB5621AE_UNIT_TYPE_US, nRetUnit, "u")
         Assert.True(USB5621AE_AUX_DelayTime(20000))
