@@ -23,7 +23,7 @@ namespace Sys
       public const int WAIT_OBJECT_0 = 0;
 
       [DllImport("Kernel32.dll")]
-      public static extern int WaitForSingleObject(IntPtr hHandle, int dwMillisenconds);
+      public static extern int WaitForSingleObject(IntPtr hHandle, int dwMilliseconds);
 
       /// <summary>
       /// Passing null for lpEventAttributes and lpName creates an unnamed event with default

@@ -81,11 +81,8 @@ namespace Sys
         [DllImport("USB5621A_64.DLL")]
         public static extern bool USB5621A_DEV_GetPhysIdx(IntPtr hDevice, ref UInt32 pPhysIdx);
 
-        /// <summary>
-        /// The index is passed by value here, although the parameter name suggests a pointer.
-        /// </summary>
         [DllImport("USB5621A_64.DLL")]
-        public static extern bool USB5621A_DEV_SetPhysIdx(IntPtr hDevice, UInt32 pPhysIdx);
+        public static extern bool USB5621A_DEV_SetPhysIdx(IntPtr hDevice, UInt32 nPhysIdx);
 
         [DllImport("USB5621A_64.DLL")]
         public static extern bool USB5621A_DEV_GetVersion(IntPtr hDevice, ref UInt32 pDllVer, ref UInt32 pDriverVer, ref UInt32 pFirmwareVer);
@@ -97,7 +94,7 @@ namespace Sys
         public static extern bool USB5621A_DEV_GetUserPID(IntPtr hDevice, ref UInt32 pUserPID);
 
         [DllImport("USB5621A_64.DLL")]
-        public static extern bool USB5621A_DEV_SetUserPID(IntPtr hDevice, UInt32 pUserPID);
+        public static extern bool USB5621A_DEV_SetUserPID(IntPtr hDevice, UInt32 nUserPID);
 
 
         // File Operation
@@ -116,11 +113,8 @@ namespace Sys
         public static extern UInt32 USB5621A_FILE_Write(IntPtr hFile, IntPtr pDataBuffer,
                         UInt32 nSizeBytes);
 
-        /// <summary>
-        /// Despite the parameter name, pass the file handle returned by USB5621A_FILE_Create.
-        /// </summary>
         [DllImport("USB5621A_64.DLL")]
-        public static extern UInt64 USB5621A_FILE_GetLength(IntPtr hDevice);
+        public static extern UInt64 USB5621A_FILE_GetLength(IntPtr hFile);
 
         [DllImport("USB5621A_64.DLL")]
         public static extern bool USB5621A_FILE_SetOffset(IntPtr hFile, Int64 nOffsetBytes, int nBaseMode);
