@@ -207,6 +207,11 @@ namespace Sys
         public struct USB5621A_AI_PARAM
         {
             public uint nSampChanCount;                     //{1 ~ 16}
+            /// <summary>
+            /// The sixteen channel slots are separate fields rather than an array so that the
+            /// struct stays blittable and inline; only the first nSampChanCount slots are meant to
+            /// be filled, and removing or reordering a slot shifts every field after it.
+            /// </summary>
             public USB5621A_AI_CH_PARAM CHParam0;
             public USB5621A_AI_CH_PARAM CHParam1;
             public USB5621A_AI_CH_PARAM CHParam2;
@@ -222,11 +227,6 @@ namespace Sys
             public USB5621A_AI_CH_PARAM CHParam12;
             public USB5621A_AI_CH_PARAM CHParam13;
             public USB5621A_AI_CH_PARAM CHParam14;
-            /// <summary>
-            /// The sixteen channel slots are separate fields rather than an array so that the
-            /// struct stays blittable and inline; only the first nSampChanCount slots are meant to
-            /// be filled, and removing or reordering a slot shifts every field after it.
-            /// </summary>
             public USB5621A_AI_CH_PARAM CHParam15;    
 
             /* Clock and Scan Operation */

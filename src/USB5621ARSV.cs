@@ -1,6 +1,5 @@
 using System.Runtime.InteropServices;
 using System;
-using System.Windows;
 
 namespace Sys
 {
@@ -13,30 +12,30 @@ namespace Sys
         //=== Static defined ===============================================
 
         // For File Create
-        public const int USB5621A_FILE_OPTMODE_CREATE_NEW = 1;	//  Creates a new file. The function fails if a specified file exists.
         /// <summary>
         /// Pass one of these four values as nOptMode to USB5621A_FILE_Create; they run 1 to 4, so
         /// zero is not a valid mode.
         /// </summary>
+        public const int USB5621A_FILE_OPTMODE_CREATE_NEW = 1;	//  Creates a new file. The function fails if a specified file exists.
         public const int USB5621A_FILE_OPTMODE_CREATE_ALWAYS = 2;	//  Creates a new file, always.							// If a file exists, the function overwrites the file, clears the existing attributes.
         public const int USB5621A_FILE_OPTMODE_OPEN_EXISTING = 3;	//	Opens the file. The function fails if the file does not exist.	
         public const int USB5621A_FILE_OPTMODE_OPEN_ALWAYS = 4;	//	Opens the file, always.	// If a file does not exist, the system creates a file with a file length of zero.
 
         // For File
-        public const int USB5621A_FILE_BASEMODE_BEGIN = 0;
         /// <summary>
         /// Base positions for USB5621A_FILE_SetOffset; the signed Int64 offset is counted from the
         /// chosen base, so a negative value with END steps back from the file end.
         /// </summary>
+        public const int USB5621A_FILE_BASEMODE_BEGIN = 0;
         public const int USB5621A_FILE_BASEMODE_CURRENT = 1;
         public const int USB5621A_FILE_BASEMODE_END = 2;
 
 
         // For Time Unit Define
-        public const int USB5621A_UNIT_TYPE_NS = 0;
         /// <summary>
         /// Time units for USB5621A_USB5621A_AUX_GetCPUTime, ordered from smallest to largest.
         /// </summary>
+        public const int USB5621A_UNIT_TYPE_NS = 0;
         public const int USB5621A_UNIT_TYPE_US = 1;
         public const int USB5621A_UNIT_TYPE_MS = 2;
         public const int USB5621A_UNIT_TYPE_S = 3;
